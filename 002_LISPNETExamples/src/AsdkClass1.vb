@@ -7,7 +7,6 @@ Imports System
 Imports System.Collections.Generic
 Imports System.Text
 Imports System.IO
-Imports Microsoft.VisualBasic
 
 ''' <summary>
 ''' Holds the LISP functions and commands of the add-in. They are registered through the
