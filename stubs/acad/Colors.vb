@@ -6,16 +6,15 @@ Namespace Autodesk.AutoCAD.Colors
     End Enum
 
     Public Class Color
-        Public ReadOnly Property ColorMethod As ColorMethod
         Public ReadOnly Property ColorIndex As Short
 
-        Private Sub New(method As ColorMethod, index As Short)
-            ColorMethod = method
+        Private Sub New(index As Short)
             ColorIndex = index
         End Sub
 
+        ''' <summary>A colour of the index; ByAci is the only method here.</summary>
         Public Shared Function FromColorIndex(method As ColorMethod, index As Short) As Color
-            Return New Color(method, index)
+            Return New Color(index)
         End Function
     End Class
 
