@@ -270,11 +270,13 @@ As ResultBuffer
 
             Dim myResultBuffer As New ResultBuffer(listArray)
 
+            oDiag.Dispose()
             Return myResultBuffer
         Else
             'Error so return a resultBuffer with a nil restype ONLY
             Dim listArray2(0) As TypedValue
             listArray2(0) = New TypedValue(LispDataType.Nil)
+            oDiag.Dispose()
             Return New ResultBuffer(listArray2)
         End If
 
@@ -356,6 +358,7 @@ ByVal rb As ResultBuffer) As Integer
                 sb.Append(vbLf & "-----------------------------")
                 ' Write out the contents of the buffer
                 ed.WriteMessage(sb.ToString())
+                rb.Dispose()
             End If
         End If
     End Sub
@@ -378,6 +381,7 @@ ByVal rb As ResultBuffer) As Integer
             End With
             ' Push list into lisp variable
             Dim stat As Integer = AcadPutSym(pr.StringResult, rb)
+            rb.Dispose()
         End If
     End Sub
 

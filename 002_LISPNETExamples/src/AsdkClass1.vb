@@ -227,6 +227,7 @@ Public Class AsdkClass1
             gPathArgs(3) = myLispArgs4
 
             Dim sendBack As New ResultBuffer(gPathArgs)
+            FrmGardenPathControls.Dispose()
 
             Return sendBack
         Else
@@ -236,6 +237,7 @@ Public Class AsdkClass1
             dNetCancel(0) = New TypedValue(LispDataType.Nil)
 
             Dim sendBack As New ResultBuffer(dNetCancel)
+            FrmGardenPathControls.Dispose()
 
             Return sendBack
         End If
@@ -292,6 +294,7 @@ Public Class AsdkClass1
 
                 sb.Append(vbLf & "-----------------------------")
                 ed.WriteMessage(sb.ToString())
+                rb.Dispose()
             End If
         End If
     End Sub
@@ -307,6 +310,7 @@ Public Class AsdkClass1
             ' UnmanagedObject hands over the native resbuf pointer, so rb must stay alive until
             ' the call returns. The symbol always receives the text "myNETSymbol".
             Dim retVal As Integer = acedPutSym(pr.StringResult, rb.UnmanagedObject)
+            rb.Dispose()
 
             If retVal <> CInt(PromptStatus.OK) Then
                 ed.WriteMessage(vbLf + "Error using acedPutSym ")
@@ -366,8 +370,9 @@ Public Class AsdkClass1
          Dim res As IntPtr = IntPtr.Zero
 
          ' acedInvoke calls the function named by the first element, passing the elements that
-         ' follow it. The result pointer res is not read.
+         ' follow it. The result pointer res is not read, only released.
          acres = acedInvoke(defunArgs.UnmanagedObject, res)
+         If res <> IntPtr.Zero Then DisposableWrapper.Create(GetType(ResultBuffer), res, True).Dispose()
 
          ' Cleanup defun arg buffer
          defunArgs.Dispose()
@@ -409,6 +414,7 @@ Public Class AsdkClass1
          Dim err As Integer
          Dim vres As IntPtr = IntPtr.Zero
          err = acedInvoke(rb.UnmanagedObject, vres)
+         If vres <> IntPtr.Zero Then DisposableWrapper.Create(GetType(ResultBuffer), vres, True).Dispose()
 
          ' Disposed before the check, so the buffer is freed even when the call fails.
          rb.Dispose()
