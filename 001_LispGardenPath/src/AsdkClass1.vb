@@ -303,16 +303,16 @@ As ResultBuffer
     End Function
 
     ''' <summary>
-    ''' Reads a LISP variable by name. A buffer is returned only when the call reports 5100 and
-    ''' hands back a non-null pointer; in every other case the result is Nothing, so callers must
-    ''' check for Nothing before use.
+    ''' Reads a LISP variable by name. A buffer is returned only when the call reports
+    ''' PromptStatus.OK and hands back a non-null pointer; in every other case the result is
+    ''' Nothing, so callers must check for Nothing before use.
     ''' </summary>
     Public Shared Function AcadGetSym( _
   ByVal varname As String, _
   ByRef stat As Integer) As ResultBuffer
         Dim rb As IntPtr = IntPtr.Zero
         stat = acedGetSym(varname, rb)
-        If (stat = 5100 AndAlso _
+        If (stat = PromptStatus.OK AndAlso _
       rb <> IntPtr.Zero) Then
             ' Passing True gives the wrapper ownership of the unmanaged buffer, so that memory is
             ' released along with the returned ResultBuffer.
@@ -377,10 +377,10 @@ ByVal rb As ResultBuffer) As Integer
             ' Create a list to be pushed into a lisp variable
             Dim rb As New ResultBuffer()
             With rb
-                .Add(New TypedValue(5005, "dotNET"))
+                .Add(New TypedValue(LispDataType.Text, "dotNET"))
             End With
             ' Push list into lisp variable
-            Dim stat As Integer = AcadPutSym(pr.StringResult, rb)
+            AcadPutSym(pr.StringResult, rb)
             rb.Dispose()
         End If
     End Sub
