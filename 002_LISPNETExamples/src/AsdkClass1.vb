@@ -68,9 +68,6 @@ Public Class AsdkClass1
         Dim lispvalue As TypedValue
 
         Dim x, y, z As Double
-        Dim newArg As TypedValue
-        Dim newArg1 As TypedValue
-        Dim newArg2 As TypedValue
         Dim newArgs(2) As TypedValue
         Dim sendBack As ResultBuffer
 
@@ -127,7 +124,6 @@ Public Class AsdkClass1
         'set the environment
         Dim acCmdLn As Editor = acadApp.DocumentManager.MdiActiveDocument.Editor
         Dim myObjectId As ObjectId
-        Dim myText As String
         Dim sendBack As ResultBuffer
 
         Dim entOpt As New PromptEntityOptions("Select Entity")
@@ -212,19 +208,10 @@ Public Class AsdkClass1
             ' If the dNetGpath function was called from the command line you 
             ' would see the returned values.
             Dim gPathArgs(3) As TypedValue
-            Dim myLispArgs1 As TypedValue
-            Dim myLispArgs2 As TypedValue
-            Dim myLispArgs3 As TypedValue
-            Dim myLispArgs4 As TypedValue
-
-            myLispArgs1 = New TypedValue(LispDataType.Double, radTile)
-            myLispArgs2 = New TypedValue(LispDataType.Double, spaceBetTiles)
-            myLispArgs3 = New TypedValue(LispDataType.Text, loadStyle)
-            myLispArgs4 = New TypedValue(LispDataType.Text, senRes)
-            gPathArgs(0) = myLispArgs1
-            gPathArgs(1) = myLispArgs2
-            gPathArgs(2) = myLispArgs3
-            gPathArgs(3) = myLispArgs4
+            gPathArgs(0) = New TypedValue(LispDataType.Double, radTile)
+            gPathArgs(1) = New TypedValue(LispDataType.Double, spaceBetTiles)
+            gPathArgs(2) = New TypedValue(LispDataType.Text, loadStyle)
+            gPathArgs(3) = New TypedValue(LispDataType.Text, senRes)
 
             Dim sendBack As New ResultBuffer(gPathArgs)
             FrmGardenPathControls.Dispose()
@@ -232,8 +219,7 @@ Public Class AsdkClass1
             Return sendBack
         Else
             ' On cancel, LISP receives nil.
-            Dim dNetCancel As TypedValue()
-            dNetCancel = New TypedValue(0) {}
+            Dim dNetCancel(0) As TypedValue
             dNetCancel(0) = New TypedValue(LispDataType.Nil)
 
             Dim sendBack As New ResultBuffer(dNetCancel)
@@ -384,8 +370,7 @@ Public Class AsdkClass1
          End If
 
          Dim sendBack As ResultBuffer
-         Dim sendBackArgs As TypedValue()
-         sendBackArgs = New TypedValue(0) {}
+         Dim sendBackArgs(0) As TypedValue
          ' The reply is fixed text and does not reflect what myFunction returned.
          sendBackArgs(0) = New TypedValue(LispDataType.Text, "called c:myFunction")
          sendBack = New ResultBuffer(sendBackArgs)
@@ -458,7 +443,6 @@ Public Class AsdkClass1
         Using trans
             Try
                 Dim ArgArr() As TypedValue
-                Dim ArgA As TypedValue
 
                 ArgArr = myLispArgs.AsArray
 
