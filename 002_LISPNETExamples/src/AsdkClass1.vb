@@ -251,7 +251,7 @@ Public Class AsdkClass1
 
         ' A zero pointer leaves nothing to wrap, so Nothing is returned, as it is for a failed
         ' call.
-        If (res = CInt(PromptStatus.OK)) AndAlso rb <> IntPtr.Zero Then
+        If res = PromptStatus.OK AndAlso rb <> IntPtr.Zero Then
             Return DisposableWrapper.Create(GetType(ResultBuffer), rb, True)
         End If
 
@@ -298,7 +298,7 @@ Public Class AsdkClass1
             Dim retVal As Integer = acedPutSym(pr.StringResult, rb.UnmanagedObject)
             rb.Dispose()
 
-            If retVal <> CInt(PromptStatus.OK) Then
+            If retVal <> PromptStatus.OK Then
                 ed.WriteMessage(vbLf + "Error using acedPutSym ")
             End If
         End If
@@ -365,7 +365,7 @@ Public Class AsdkClass1
 
          ' The argument buffer is disposed before the status check, so it is freed even when the
          ' exception is thrown.
-         If acres <> CInt(PromptStatus.OK) Then
+         If acres <> PromptStatus.OK Then
             Throw New System.Exception("Something wrong")
          End If
 
@@ -403,7 +403,7 @@ Public Class AsdkClass1
 
          ' Disposed before the check, so the buffer is freed even when the call fails.
          rb.Dispose()
-         If err <> CInt(PromptStatus.OK) Then
+         If err <> PromptStatus.OK Then
             Throw New System.Exception("Something wrong")
          End If
          '--------------------------------------------------------------------
