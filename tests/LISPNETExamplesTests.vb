@@ -3,7 +3,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput
 Imports Xunit
 
-''' <summary>Part 002 through the stand-in's command line (jobs 10 to 19).</summary>
+''' <summary>Part 002 through the stand-in's command line.</summary>
 Public Class LISPNETExamplesTests
     Private Const Plugin As String = "LISPNETExamples.dll"
 

@@ -2,7 +2,7 @@ Imports Acad
 Imports Autodesk.AutoCAD.EditorInput
 Imports Xunit
 
-''' <summary>Part 001 through the stand-in's command line (jobs 1 to 9).</summary>
+''' <summary>Part 001 through the stand-in's command line.</summary>
 Public Class LispGardenPathTests
     Private Const Plugin As String = "LispGardenPath.dll"
 

@@ -1,5 +1,5 @@
 ' Stand-in for the host's Autodesk.AutoCAD.DatabaseServices API: only what the plug-ins call, over
-' one new drawing that holds what the jobs need.
+' one new drawing that holds what the parts need.
 Imports System.Globalization
 Imports System.Runtime.InteropServices
 Imports Autodesk.AutoCAD.Runtime
