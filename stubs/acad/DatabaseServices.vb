@@ -27,10 +27,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private ReadOnly m_values As List(Of TypedValue)
 
-        Public Sub New()
-            Me.New(Allocate(New TypedValue() {}), True)
-        End Sub
-
         Public Sub New(ParamArray values As TypedValue())
             Me.New(Allocate(values), True)
         End Sub
